@@ -1,0 +1,8 @@
+Imports Windows.System
+
+''' <summary>
+''' Declares no members.
+''' </summary>
+Public Class clsLocalMachine
+
+End Class
