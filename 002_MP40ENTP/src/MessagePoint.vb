@@ -335,9 +335,7 @@ Public Class MessagePoint
     ' only the message is rethrown.
     For n As Integer = 1 To 50
       Try
-        ' Determine the type specified by the CLSID
-        Dim myType As Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("91493441-5A91-11CF-8700-00AA0060263B"))
-        _PPT = CType(Activator.CreateInstance(myType), Microsoft.Office.Interop.PowerPoint.Application)
+        _PPT = CType(CreateObject("PowerPoint.Application"), Microsoft.Office.Interop.PowerPoint.Application)
 
         Try
 
@@ -395,7 +393,7 @@ Public Class MessagePoint
         Variables._Logging.LogMessageToFile("Checking presentation ")
         Try
           ' Check the presentation.
-          If EndOnMouse = False Then
+          If EndOnMouse Then
             ' LoopUntilStopped is turned off here, but StartPowerPointSlideShow turns it back on
             ' before Run, so the show that runs always loops.
             If OpenPresentation.SlideShowSettings.LoopUntilStopped Then OpenPresentation.SlideShowSettings.LoopUntilStopped = MsoTriState.msoFalse
@@ -419,7 +417,7 @@ Public Class MessagePoint
                 If .SlideShowTransition.AdvanceTime = 0 AndAlso OpenPresentation.Slides.Count > 1 Then .SlideShowTransition.AdvanceTime = 5
               End With
             Next
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objSlide)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objSlide) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objSlide)
           End If
           Variables._Logging.LogMessageToFile("Presentation checked")
           Exit For
@@ -469,7 +467,7 @@ Public Class MessagePoint
           Forms.Application.DoEvents()
           ' Bring pp to front.
           BringPowerPointToFront(p.FullName)
-          System.Runtime.InteropServices.Marshal.ReleaseComObject(sspp)
+          If System.Runtime.InteropServices.Marshal.IsComObject(sspp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(sspp)
           ' required by win95/98
           Forms.Application.DoEvents()
           Variables._Logging.LogMessageToFile("Slideshow checked ")

@@ -1,0 +1,71 @@
+''' <summary>
+''' The PowerPoint screensaver (002) as Windows starts it: frmMain with /s, /c, reading the INI that
+''' the Sync program writes, playing through MessagePoint and the PowerPoint stand-in.
+''' </summary>
+<Collection("X display")>
+Public Class PowerPointPlayerTests
+    Private Shared ReadOnly Deck As String = Path.Combine(ProgramRun.BinFolder, "..", "stubs", "ClientAppApi", "files", "Welcome.pptx")
+
+    Private Shared Function StartShow(run As ProgramRun) As ProgramRun
+        Dim cache As String = Path.Combine(run.Home, "cache")
+        Directory.CreateDirectory(cache)
+        File.Copy(Deck, Path.Combine(cache, "Welcome.pptx"))
+        File.AppendAllText(run.IniFile, "CachedActiveFile=" & Path.Combine(cache, "Welcome.pptx") & vbLf)
+        run.Start("MP40ENTP.exe", "/s")
+        run.WaitFor("Screensaver started")
+        Return run
+    End Function
+
+    <Fact>
+    Public Sub PlaysTheCachedDeckWithoutHiddenSlidesInALoopUntilEscape()
+        Using run = StartShow(New ProgramRun("[ScreenSaver]" & vbLf & "ActiveFile=Welcome.pptx" & vbLf & "ActiveFileCopied=1" & vbLf & "FileID=3" & vbLf))
+            ' Four slides, the second hidden, the third without timing (5 s): 1, 2, 3, then 1 again.
+            run.WaitFor("PresentationNextSlide 3", 15)
+            Assert.DoesNotContain(run.Output, Function(l) l.Contains("PresentationNextSlide 4"))
+            run.WaitFor("PresentationNextSlide 1", 5, times:=2)
+            ProgramRun.XDoTool("key Escape")
+            run.WaitForExit()
+            run.WaitFor("KeyPress detected and stopping", 0)
+            run.WaitFor("Slideshow end", 0)
+            run.WaitFor("PresentationClose", 0)
+            run.WaitFor("Stop PowerPoint", 0)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AMouseMoveEndsTheShow()
+        Using run = StartShow(New ProgramRun("[ScreenSaver]" & vbLf & "ActiveFile=Welcome.pptx" & vbLf & "ActiveFileCopied=1" & vbLf & "FileID=3" & vbLf))
+            ProgramRun.XDoTool("mousemove 10 10")
+            run.WaitForExit()
+            run.WaitFor("Mouse move detected and stopping", 0)
+            run.WaitFor("Stop PowerPoint", 0)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StopsWhenTheFileIsNotCopiedOrNoCachedFileIsSet()
+        Using run As New ProgramRun("[ScreenSaver]" & vbLf & "ActiveFile=Welcome.pptx" & vbLf & "ActiveFileCopied=0" & vbLf & "CachedActiveFile=" & Deck & vbLf)
+            run.Start("MP40ENTP.exe", "/s")
+            run.WaitForExit()
+            run.WaitFor("ActiveFile is not copied.", 0)
+        End Using
+        Using run As New ProgramRun("[ScreenSaver]" & vbLf & "ActiveFile=Welcome.pptx" & vbLf & "ActiveFileCopied=1" & vbLf)
+            run.Start("MP40ENTP.exe", "/s")
+            run.WaitForExit()
+            run.WaitFor("Stopping because no cached active file is set.", 0)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ConfigureShowsAMessage()
+        Using run As New ProgramRun("")
+            run.Start("MP40ENTP.exe", "/c")
+            Dim until As Date = Now.AddSeconds(20)
+            Do Until ProgramRun.XDoTool("search --name ^MP40ENTP$") = 0
+                Assert.True(Now < until, "No message box")
+                Threading.Thread.Sleep(200)
+            Loop
+            Assert.DoesNotContain(run.Output, Function(l) l.Contains("Starting screensaver"))
+        End Using
+    End Sub
+End Class
