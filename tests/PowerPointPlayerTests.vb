@@ -68,4 +68,13 @@ Public Class PowerPointPlayerTests
             Assert.DoesNotContain(run.Output, Function(l) l.Contains("Starting screensaver"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub CountsAViewOfTheFileOnTheServer()
+        Dim url As String = Nothing
+        Using server = ProgramRun.StartServer(url), run = StartShow(New ProgramRun("[Connection]" & vbLf & "Server=" & url & vbLf & "[ScreenSaver]" & vbLf & "ActiveFile=Welcome.pptx" & vbLf & "ActiveFileCopied=1" & vbLf & "FileID=1" & vbLf))
+            server.WaitFor("/api/ClientAppApi/IncrementVideo?FileID=1 -> 200")
+            Assert.Contains("""Views"": 2", New Net.WebClient().DownloadString(url & "api/ClientAppApi/IncrementVideo?FileID=1"))
+        End Using
+    End Sub
 End Class

@@ -50,6 +50,25 @@ Public Class ProgramRun
         Assert.True(Process.WaitForExit(seconds * 1000), "Still running:" & vbLf & String.Join(vbLf, Output))
     End Sub
 
+    ''' <summary>Starts the ClientAppApi stand-in on a free port with a copy of its shipped data.</summary>
+    Public Shared Function StartServer(ByRef url As String) As ProgramRun
+        Dim server As New ProgramRun("")
+        Dim stub As String = Path.Combine(BinFolder, "..", "stubs", "ClientAppApi")
+        File.Copy(Path.Combine(stub, "data.json"), Path.Combine(server.Home, "data.json"))
+        Directory.CreateDirectory(Path.Combine(server.Home, "files"))
+        For Each f As String In Directory.GetFiles(Path.Combine(stub, "files"))
+            File.Copy(f, Path.Combine(server.Home, "files", Path.GetFileName(f)))
+        Next
+        Dim free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        free.Start()
+        Dim port As Integer = CType(free.LocalEndpoint, Net.IPEndPoint).Port
+        free.Stop()
+        server.Start("ClientAppApi.exe", port & " """ & Path.Combine(server.Home, "data.json") & """")
+        server.WaitFor("ClientAppApi stand-in on")
+        url = "http://127.0.0.1:" & port & "/"
+        Return server
+    End Function
+
     Public Shared Function XDoTool(args As String) As Integer
         Using p As Process = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
             p.WaitForExit()
