@@ -29,6 +29,7 @@ Public Class ProgramRun
         psi.EnvironmentVariables("HOME") = Home
         psi.EnvironmentVariables("XDG_CONFIG_HOME") = Path.Combine(Home, ".config")
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        psi.EnvironmentVariables("PATH") = Path.Combine(BinFolder, "..", "stubs", "commands") & ":" & Environment.GetEnvironmentVariable("PATH")
         Process = New Process With {.StartInfo = psi}
         AddHandler Process.OutputDataReceived, Sub(s, e) If e.Data IsNot Nothing Then Output.Enqueue(e.Data)
         AddHandler Process.ErrorDataReceived, Sub(s, e) If e.Data IsNot Nothing Then Output.Enqueue(e.Data)

@@ -1,6 +1,7 @@
 /* Stand-in for the few Windows user32 functions the programs call, built as libuser32.so so that
  * Mono loads it for Declare ... Lib "user32". The low-level keyboard hook watches the X display
- * (XRecord) and calls the hook procedure with WM_KEYDOWN and the virtual-key code of each key. */
+ * (XRecord) and calls the hook procedure with WM_KEYDOWN and the virtual-key code of each key.
+ * The desktop settings are only reported on standard error. */
 #include <stdio.h>
 #include <string.h>
 #include <unistd.h>
@@ -84,4 +85,9 @@ int UnhookWindowsHookEx(void *hook) {
 
 long CallNextHookEx(void *hook, int code, long wParam, void *lParam) {
     return 0;
+}
+
+int SystemParametersInfoA(unsigned int action, unsigned int param, const char *value, unsigned int winIni) {
+    if (action == 20) fprintf(stderr, "user32 stand-in: desktop wallpaper \"%s\"\n", value ? value : "");
+    return 1;
 }

@@ -1,0 +1,100 @@
+''' <summary>
+''' The Sync program (001) as a user meets it: its tray icon (in trayer), the menu, the settings
+''' dialog, driven with xdotool.
+''' </summary>
+<Collection("X display")>
+Public Class SyncProgramTests
+    Implements IDisposable
+
+    Private ReadOnly Tray As Process = Process.Start(New ProcessStartInfo("trayer", "--edge top --align right --widthtype pixel --width 100 --height 24") With {.UseShellExecute = False})
+    Private ReadOnly Runs As New List(Of ProgramRun)
+
+    Private Function StartSync(run As ProgramRun) As ProgramRun
+        Runs.Add(run)
+        run.Start("MP40Sync.exe", "")
+        run.WaitFor("MP40Sync 1.0.0.0")
+        Threading.Thread.Sleep(1500)
+        Return run
+    End Function
+
+    ''' <summary>Clicks the tray icon (the last one in trayer) with a button, once or twice.</summary>
+    Private Shared Sub ClickTrayIcon(button As Integer, Optional times As Integer = 1)
+        ProgramRun.XDoTool("mousemove 1012 12 click --repeat " & times & " --delay 80 " & button)
+        Threading.Thread.Sleep(700)
+    End Sub
+
+    Private Shared Sub ChooseFromMenu(item As String)
+        ClickTrayIcon(3)
+        ProgramRun.XDoTool("mousemove " & If(item = "Settings", "930 25", "930 47") & " click 1")
+    End Sub
+
+    Private Shared Sub WaitForWindow(name As String)
+        Dim until As Date = Now.AddSeconds(15)
+        Do Until ProgramRun.XDoTool("search --onlyvisible --name """ & name & """") = 0
+            Assert.True(Now < until, "No window " & name)
+            Threading.Thread.Sleep(200)
+        Loop
+    End Sub
+
+    ''' <summary>Opens the settings from the tray menu and clicks into the server field.</summary>
+    Private Shared Sub OpenSettings()
+        ChooseFromMenu("Settings")
+        WaitForWindow("MessagePoint settings")
+        ProgramRun.XDoTool("mousemove 600 173 click 1")
+    End Sub
+
+    <Fact>
+    Public Sub ExitEndsTheProgram()
+        Dim run = StartSync(New ProgramRun(""))
+        ChooseFromMenu("Exit")
+        run.WaitForExit()
+    End Sub
+
+    <Fact>
+    Public Sub SettingsAreSavedAndSurviveARestart()
+        Dim run = StartSync(New ProgramRun(""))
+        OpenSettings()
+        ' Server, auto-start, double-click choice "Open Settings", OK.
+        ProgramRun.XDoTool("type http://127.0.0.1:9")
+        ProgramRun.XDoTool("mousemove 267 362 click 1 mousemove 700 389 click 1 sleep 0.5 mousemove 540 439 click 1 mousemove 792 603 click 1")
+        Threading.Thread.Sleep(1000)
+        Dim ini As String = File.ReadAllText(run.IniFile)
+        Assert.Contains("Server=http://127.0.0.1:9/", ini)
+        Assert.Contains("OnDoubleClickMPIconAction=2", ini)
+        Dim runKey As String = Path.Combine(run.Home, ".mono", "registry", "CurrentUser", "software", "microsoft", "windows", "currentversion", "run", "values.xml")
+        ChooseFromMenu("Exit")
+        run.WaitForExit()
+        Assert.Contains("MP40Sync.exe", File.ReadAllText(runKey))
+
+        ' Started again, a double-click does the saved action: open the settings.
+        Dim again As New ProgramRun("")
+        File.Copy(run.IniFile, again.IniFile, True)
+        StartSync(again)
+        ClickTrayIcon(1, 2)
+        WaitForWindow("MessagePoint settings")
+    End Sub
+
+    <Fact>
+    Public Sub TestAsksTheServerAndTheLinkOpensTheControlPanel()
+        Dim url As String = Nothing
+        Dim server = ProgramRun.StartServer(url)
+        Runs.Add(server)
+        Dim run = StartSync(New ProgramRun(""))
+        OpenSettings()
+        ProgramRun.XDoTool("type " & url)
+        ProgramRun.XDoTool("key Tab space")
+        server.WaitFor("/api/ClientAppApi/getdate -> 200")
+        run.WaitFor("""Status"": ""success""")
+        WaitForWindow("MessagePoint Enterprise edition")
+        ProgramRun.XDoTool("key Return")
+        ProgramRun.XDoTool("mousemove 465 295 click 1")
+        run.WaitFor("control.exe stand-in: /name Microsoft.Personalization /page pageWallpaper")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each r In Runs
+            r.Dispose()
+        Next
+        Tray.Kill()
+    End Sub
+End Class
