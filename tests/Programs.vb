@@ -49,6 +49,7 @@ Public Class ProgramRun
 
     Public Sub WaitForExit(Optional seconds As Integer = 20)
         Assert.True(Process.WaitForExit(seconds * 1000), "Still running:" & vbLf & String.Join(vbLf, Output))
+        Process.WaitForExit() ' and for the rest of its output
     End Sub
 
     ''' <summary>Starts the ClientAppApi stand-in on a free port with a copy of its shipped data.</summary>

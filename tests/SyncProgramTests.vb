@@ -91,6 +91,30 @@ Public Class SyncProgramTests
         run.WaitFor("control.exe stand-in: /name Microsoft.Personalization /page pageWallpaper")
     End Sub
 
+    <Fact>
+    Public Sub SyncAtStartAppliesTheChannel()
+        Dim url As String = Nothing
+        Dim server = ProgramRun.StartServer(url)
+        Runs.Add(server)
+        Dim data As String = Path.Combine(server.Home, "data.json")
+        File.WriteAllText(data, File.ReadAllText(data).Replace("""UserName"": ""root""", """UserName"": """ & Environment.UserName & """"))
+        Dim run As New ProgramRun("[Connection]" & vbLf & "Server=" & url & vbLf)
+        Directory.CreateDirectory(Path.Combine(run.Home, "Pictures"))
+        StartSync(run)
+        run.WaitFor("user32 stand-in: desktop wallpaper """ & Path.Combine(server.Home, "files", "Wallpaper.png") & """")
+        run.WaitFor("Launcher stand-in: launch lockcreator:?MessagePointLockScreenImage.jpg")
+        Dim ini As String = File.ReadAllText(run.IniFile)
+        Assert.Contains("ActiveFile=" & Path.Combine(server.Home, "files", "Welcome.pptx"), ini)
+        Assert.Contains("ActiveFileCopied=1", ini)
+        Assert.Contains("TickerSpeed=200", ini)
+        WaitForWindow("Your desktop is now managed by the Reception channel.")
+        ChooseFromMenu("Exit")
+        run.WaitForExit()
+        Dim desktop As String = File.ReadAllText(Path.Combine(run.Home, ".mono", "registry", "CurrentUser", "control panel", "desktop", "values.xml"))
+        Assert.Contains(Path.Combine(ProgramRun.BinFolder, "MP40ENTP.exe"), desktop)
+        Assert.Contains("type=""int"">300<", desktop)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each r In Runs
             r.Dispose()

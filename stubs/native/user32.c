@@ -91,3 +91,10 @@ int SystemParametersInfoA(unsigned int action, unsigned int param, const char *v
     if (action == 20) fprintf(stderr, "user32 stand-in: desktop wallpaper \"%s\"\n", value ? value : "");
     return 1;
 }
+
+int SetSysColors(int count, const int *elements, const unsigned int *colors) {
+    int i;
+    for (i = 0; i < count; i++)
+        fprintf(stderr, "user32 stand-in: system colour %d = %06X\n", elements[i], colors[i]);
+    return 1;
+}
