@@ -56,7 +56,8 @@ Public Class ProgramRun
     Public Shared Function StartServer(ByRef url As String) As ProgramRun
         Dim server As New ProgramRun("")
         Dim stub As String = Path.Combine(BinFolder, "..", "stubs", "ClientAppApi")
-        File.Copy(Path.Combine(stub, "data.json"), Path.Combine(server.Home, "data.json"))
+        ' The shipped data maps "root" to its channel; here it is whoever runs the tests.
+        File.WriteAllText(Path.Combine(server.Home, "data.json"), File.ReadAllText(Path.Combine(stub, "data.json")).Replace("""UserName"": ""root""", """UserName"": """ & Environment.UserName & """"))
         Directory.CreateDirectory(Path.Combine(server.Home, "files"))
         For Each f As String In Directory.GetFiles(Path.Combine(stub, "files"))
             File.Copy(f, Path.Combine(server.Home, "files", Path.GetFileName(f)))

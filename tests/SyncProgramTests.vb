@@ -96,8 +96,6 @@ Public Class SyncProgramTests
         Dim url As String = Nothing
         Dim server = ProgramRun.StartServer(url)
         Runs.Add(server)
-        Dim data As String = Path.Combine(server.Home, "data.json")
-        File.WriteAllText(data, File.ReadAllText(data).Replace("""UserName"": ""root""", """UserName"": """ & Environment.UserName & """"))
         Dim run As New ProgramRun("[Connection]" & vbLf & "Server=" & url & vbLf)
         Directory.CreateDirectory(Path.Combine(run.Home, "Pictures"))
         StartSync(run)

@@ -11,11 +11,6 @@ Public Class SyncRulesTests
     Private ReadOnly Server As ProgramRun = ProgramRun.StartServer(Url)
     Private ReadOnly DataFile As String = Path.Combine(Server.Home, "data.json")
 
-    Public Sub New()
-        ' The shipped data maps "root" to its channel; here it is whoever runs the tests.
-        EditData("""UserName"": ""root""", """UserName"": """ & Environment.UserName & """")
-    End Sub
-
     Private Sub EditData(text As String, replacement As String)
         Dim data As String = File.ReadAllText(DataFile)
         Assert.Contains(text, data)
