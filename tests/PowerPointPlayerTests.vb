@@ -57,6 +57,25 @@ Public Class PowerPointPlayerTests
     End Sub
 
     <Fact>
+    Public Sub CopiesTheCachedFileForPlayingOnlyWhenItIsNewer()
+        Dim ini As String = "[ScreenSaver]" & vbLf & "ActiveFile=Welcome.pptx" & vbLf & "ActiveFileCopied=1" & vbLf & "FileID=3" & vbLf
+        Using run = StartShow(New ProgramRun(ini))
+            Assert.Contains("ScreenSaverActiveFile=", File.ReadAllText(run.IniFile))
+            File.WriteAllText(run.IniFile, File.ReadAllText(run.IniFile).Replace("ScreenSaverActiveFile=", "Played="))
+            Dim cached As String = Path.Combine(run.Home, "cache", "Welcome.pptx")
+            run.Process.Kill()
+            run.Start("MP40ENTP.exe", "/s")
+            run.WaitFor("Screensaver started", times:=2)
+            Assert.DoesNotContain("ScreenSaverActiveFile=", File.ReadAllText(run.IniFile))
+            run.Process.Kill()
+            File.SetLastWriteTimeUtc(cached, Date.UtcNow.AddMinutes(1))
+            run.Start("MP40ENTP.exe", "/s")
+            run.WaitFor("Screensaver started", times:=3)
+            Assert.Contains("ScreenSaverActiveFile=", File.ReadAllText(run.IniFile))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ConfigureShowsAMessage()
         Using run As New ProgramRun("")
             run.Start("MP40ENTP.exe", "/c")

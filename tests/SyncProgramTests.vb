@@ -96,7 +96,7 @@ Public Class SyncProgramTests
         Dim url As String = Nothing
         Dim server = ProgramRun.StartServer(url)
         Runs.Add(server)
-        Dim run As New ProgramRun("[Connection]" & vbLf & "Server=" & url & vbLf)
+        Dim run As New ProgramRun("[Connection]" & vbLf & "Server=" & url & vbLf & "[Sync]" & vbLf & "OnDoubleClickMPIconAction=1" & vbLf)
         Directory.CreateDirectory(Path.Combine(run.Home, "Pictures"))
         StartSync(run)
         run.WaitFor("user32 stand-in: desktop wallpaper """ & Path.Combine(server.Home, "files", "Wallpaper.png") & """")
@@ -106,6 +106,11 @@ Public Class SyncProgramTests
         Assert.Contains("ActiveFileCopied=1", ini)
         Assert.Contains("TickerSpeed=200", ini)
         WaitForWindow("Your desktop is now managed by the Reception channel.")
+
+        ' A double-click runs the screensaver that the sync chose, on the file it copied.
+        ClickTrayIcon(1, 2)
+        server.WaitFor("/api/ClientAppApi/IncrementVideo?FileID=1 -> 200")
+        ProgramRun.XDoTool("key Escape")
         ChooseFromMenu("Exit")
         run.WaitForExit()
         Dim desktop As String = File.ReadAllText(Path.Combine(run.Home, ".mono", "registry", "CurrentUser", "control panel", "desktop", "values.xml"))
