@@ -4,6 +4,7 @@
 ''' </summary>
 <Collection("X display")>
 Public Class PowerPointPlayerTests
+    Private Const CopiedDeck As String = "[ScreenSaver]" & vbLf & "ActiveFile=Welcome.pptx" & vbLf & "ActiveFileCopied=1" & vbLf & "FileID=1" & vbLf
     Private Shared ReadOnly Deck As String = Path.Combine(ProgramRun.BinFolder, "..", "stubs", "ClientAppApi", "files", "Welcome.pptx")
 
     Private Shared Function StartShow(run As ProgramRun) As ProgramRun
@@ -18,7 +19,7 @@ Public Class PowerPointPlayerTests
 
     <Fact>
     Public Sub PlaysTheCachedDeckWithoutHiddenSlidesInALoopUntilEscape()
-        Using run = StartShow(New ProgramRun("[ScreenSaver]" & vbLf & "ActiveFile=Welcome.pptx" & vbLf & "ActiveFileCopied=1" & vbLf & "FileID=3" & vbLf))
+        Using run = StartShow(New ProgramRun(CopiedDeck))
             ' Four slides, the second hidden, the third without timing (5 s): 1, 2, 3, then 1 again.
             run.WaitFor("PresentationNextSlide 3", 15)
             Assert.DoesNotContain(run.Output, Function(l) l.Contains("PresentationNextSlide 4"))
@@ -34,7 +35,7 @@ Public Class PowerPointPlayerTests
 
     <Fact>
     Public Sub AMouseMoveEndsTheShow()
-        Using run = StartShow(New ProgramRun("[ScreenSaver]" & vbLf & "ActiveFile=Welcome.pptx" & vbLf & "ActiveFileCopied=1" & vbLf & "FileID=3" & vbLf))
+        Using run = StartShow(New ProgramRun(CopiedDeck))
             ProgramRun.XDoTool("mousemove 10 10")
             run.WaitForExit()
             run.WaitFor("Mouse move detected and stopping", 0)
@@ -58,8 +59,7 @@ Public Class PowerPointPlayerTests
 
     <Fact>
     Public Sub CopiesTheCachedFileForPlayingOnlyWhenItIsNewer()
-        Dim ini As String = "[ScreenSaver]" & vbLf & "ActiveFile=Welcome.pptx" & vbLf & "ActiveFileCopied=1" & vbLf & "FileID=3" & vbLf
-        Using run = StartShow(New ProgramRun(ini))
+        Using run = StartShow(New ProgramRun(CopiedDeck))
             Assert.Contains("ScreenSaverActiveFile=", File.ReadAllText(run.IniFile))
             File.WriteAllText(run.IniFile, File.ReadAllText(run.IniFile).Replace("ScreenSaverActiveFile=", "Played="))
             Dim cached As String = Path.Combine(run.Home, "cache", "Welcome.pptx")
@@ -91,7 +91,7 @@ Public Class PowerPointPlayerTests
     <Fact>
     Public Sub CountsAViewOfTheFileOnTheServer()
         Dim url As String = Nothing
-        Using server = ProgramRun.StartServer(url), run = StartShow(New ProgramRun("[Connection]" & vbLf & "Server=" & url & vbLf & "[ScreenSaver]" & vbLf & "ActiveFile=Welcome.pptx" & vbLf & "ActiveFileCopied=1" & vbLf & "FileID=1" & vbLf))
+        Using server = ProgramRun.StartServer(url), run = StartShow(New ProgramRun("[Connection]" & vbLf & "Server=" & url & vbLf & CopiedDeck))
             server.WaitFor("/api/ClientAppApi/IncrementVideo?FileID=1 -> 200")
             Assert.Contains("""Views"": 2", New Net.WebClient().DownloadString(url & "api/ClientAppApi/IncrementVideo?FileID=1"))
         End Using

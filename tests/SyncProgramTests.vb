@@ -17,6 +17,12 @@ Public Class SyncProgramTests
         Return run
     End Function
 
+    Private Function StartServer(ByRef url As String) As ProgramRun
+        Dim server = ProgramRun.StartServer(url)
+        Runs.Add(server)
+        Return server
+    End Function
+
     ''' <summary>Clicks the tray icon (the last one in trayer) with a button, once or twice.</summary>
     Private Shared Sub ClickTrayIcon(button As Integer, Optional times As Integer = 1)
         ProgramRun.XDoTool("mousemove 1012 12 click --repeat " & times & " --delay 80 " & button)
@@ -77,8 +83,7 @@ Public Class SyncProgramTests
     <Fact>
     Public Sub TestAsksTheServerAndTheLinkOpensTheControlPanel()
         Dim url As String = Nothing
-        Dim server = ProgramRun.StartServer(url)
-        Runs.Add(server)
+        Dim server = StartServer(url)
         Dim run = StartSync(New ProgramRun(""))
         OpenSettings()
         ProgramRun.XDoTool("type " & url)
@@ -94,8 +99,7 @@ Public Class SyncProgramTests
     <Fact>
     Public Sub SyncAtStartAppliesTheChannel()
         Dim url As String = Nothing
-        Dim server = ProgramRun.StartServer(url)
-        Runs.Add(server)
+        Dim server = StartServer(url)
         Dim run As New ProgramRun("[Connection]" & vbLf & "Server=" & url & vbLf & "[Sync]" & vbLf & "OnDoubleClickMPIconAction=1" & vbLf)
         Directory.CreateDirectory(Path.Combine(run.Home, "Pictures"))
         StartSync(run)
