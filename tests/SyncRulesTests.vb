@@ -87,11 +87,14 @@ Public Class SyncRulesTests
         frmMain.CopyActiveFile(s)
         Assert.Equal("kept", File.ReadAllText(cached))
 
-        ' Another FileID, a missing copy, an older copy: copied again.
+        ' Another FileID, a missing copy, an older copy: copied again. The copy of a file dated
+        ' earlier than the last one takes the time of copying, so the players take it too.
         EditData("""FileID"": 1", """FileID"": 2")
+        File.SetLastWriteTimeUtc(s.ActiveFile, Date.UtcNow.AddDays(-10))
         s.Synchronize()
         frmMain.CopyActiveFile(s)
         Assert.NotEqual("kept", File.ReadAllText(cached))
+        Assert.InRange(File.GetLastWriteTimeUtc(cached), Date.UtcNow.AddMinutes(-1), Date.UtcNow)
         Assert.Equal("2", ReadIni(ccINIFile, "ScreenSaver", "FileID"))
         File.Delete(cached)
         frmMain.CopyActiveFile(s)

@@ -19,12 +19,12 @@ Public Class clsNotifications
 
             If value Is Nothing Then Exit Property
 
-            ' The timer is created only once, with a 30-second interval. Setting the server again
-            ' reuses the existing timer.
+            ' The timer is created only once, at the stored RefreshRate (10 seconds unless set).
+            ' Setting the server again reuses the existing timer.
             If _tmrRefresh Is Nothing Then
                 _tmrRefresh = New System.Timers.Timer()
                 With _tmrRefresh
-                    .Interval = 30000 '30 seconds
+                    .Interval = _RefreshInterval * 1000
                     .AutoReset = True
                     .Enabled = True
                     .Start()

@@ -276,8 +276,7 @@ namespace MP40ENTV
                 return;
             }
             double dist = GetDistance(p.X, p.Y);
-            // Compares the squared distance, so a jump of 8 px (64) already exceeds 50 and closes
-            // the app.
+            // A jump of more than 50 px from the first stored point closes the app.
             if (dist > 50)
             {      // if too big; kill
                 Application.Current.Shutdown();
@@ -291,11 +290,11 @@ namespace MP40ENTV
             }
         }
         /// <summary>
-        /// Returns the squared distance from the first stored point; no square root is taken.
+        /// Returns the distance in pixels from the first stored point.
         /// </summary>
         private double GetDistance(double x, double y)
         {
-            return (Math.Pow(prevX - x, 2) + Math.Pow(prevY - y, 2));
+            return Math.Sqrt(Math.Pow(prevX - x, 2) + Math.Pow(prevY - y, 2));
         }
     }
 }
