@@ -62,18 +62,23 @@ Public Class ProgramRun
         For Each f As String In Directory.GetFiles(Path.Combine(stub, "files"))
             File.Copy(f, Path.Combine(server.Home, "files", Path.GetFileName(f)))
         Next
-        Dim free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        free.Start()
-        Dim port As Integer = CType(free.LocalEndpoint, Net.IPEndPoint).Port
-        free.Stop()
+        Dim port As Integer = FreePort()
         server.Start("ClientAppApi.exe", port & " """ & Path.Combine(server.Home, "data.json") & """")
         server.WaitFor("ClientAppApi stand-in on")
         url = "http://127.0.0.1:" & port & "/"
         Return server
     End Function
 
-    Public Shared Function XDoTool(args As String) As Integer
+    Public Shared Function FreePort() As Integer
+        Dim free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        free.Start()
+        FreePort = CType(free.LocalEndpoint, Net.IPEndPoint).Port
+        free.Stop()
+    End Function
+
+    Public Shared Function XDoTool(args As String, Optional ByRef output As String = Nothing) As Integer
         Using p As Process = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            output = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
             Return p.ExitCode
         End Using

@@ -42,6 +42,14 @@ Public Class SyncProgramTests
         Loop
     End Sub
 
+    ''' <summary>Waits for the program's message box and returns its height.</summary>
+    Private Shared Function MessageBoxHeight() As Integer
+        WaitForWindow("MessagePoint Enterprise edition")
+        Dim geometry As String = Nothing
+        ProgramRun.XDoTool("search --onlyvisible --name ""MessagePoint Enterprise edition"" getwindowgeometry", geometry)
+        Return CInt(Text.RegularExpressions.Regex.Match(geometry, "Geometry: \d+x(\d+)").Groups(1).Value)
+    End Function
+
     ''' <summary>Opens the settings from the tray menu and clicks into the server field.</summary>
     Private Shared Sub OpenSettings()
         ChooseFromMenu("Settings")
@@ -90,8 +98,26 @@ Public Class SyncProgramTests
         ProgramRun.XDoTool("key Tab space")
         server.WaitFor("/api/ClientAppApi/getdate -> 200")
         run.WaitFor("""Status"": ""success""")
-        WaitForWindow("MessagePoint Enterprise edition")
+        Dim connected As Integer = MessageBoxHeight()
         ProgramRun.XDoTool("key Return")
+
+        ' A server that answers without a Status is not taken for a MessagePoint server: the
+        ' taller failure message shows.
+        Dim other As New Net.HttpListener
+        other.Prefixes.Add("http://127.0.0.1:" & ProgramRun.FreePort() & "/")
+        other.Start()
+        other.BeginGetContext(Sub(ar)
+                                  Dim context As Net.HttpListenerContext = other.EndGetContext(ar)
+                                  Dim body As Byte() = Text.Encoding.UTF8.GetBytes("{""Date"": ""2026-12-16T00:00:00Z""}")
+                                  context.Response.OutputStream.Write(body, 0, body.Length)
+                                  context.Response.Close()
+                              End Sub, Nothing)
+        ProgramRun.XDoTool("mousemove 600 173 click 1 key ctrl+a")
+        ProgramRun.XDoTool("type " & other.Prefixes(0))
+        ProgramRun.XDoTool("key Tab space")
+        Assert.True(MessageBoxHeight() > connected, "The success message shows")
+        ProgramRun.XDoTool("key Return")
+        other.Close()
         ProgramRun.XDoTool("mousemove 465 295 click 1")
         run.WaitFor("control.exe stand-in: /name Microsoft.Personalization /page pageWallpaper")
     End Sub
@@ -119,7 +145,7 @@ Public Class SyncProgramTests
         run.WaitForExit()
         Dim desktop As String = File.ReadAllText(Path.Combine(run.Home, ".mono", "registry", "CurrentUser", "control panel", "desktop", "values.xml"))
         Assert.Contains(Path.Combine(ProgramRun.BinFolder, "MP40ENTP.exe"), desktop)
-        Assert.Contains("type=""int"">300<", desktop)
+        Assert.Contains("type=""string"">300<", desktop)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

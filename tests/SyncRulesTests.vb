@@ -105,6 +105,22 @@ Public Class SyncRulesTests
         Assert.NotEqual("old", File.ReadAllText(cached))
     End Sub
 
+    <Fact>
+    Public Sub ALogThatCannotBeWrittenNorReportedDoesNotStopTheCaller()
+        ' The log folder cannot be made (a file holds its place), nor the event source registered.
+        Dim blocked As String = "mp40test-" & Guid.NewGuid.ToString("N")
+        Dim blocker As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), blocked)
+        File.WriteAllText(blocker, "")
+        Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & blocker & "/events")
+        Try
+            Call New MP40Sync.Logging(blocked, "MP40Sync", "Sync", "1").LogMessageToFile("Sync message")
+            Call New MP40ENTP.Logging(blocked, "MP40ENT", "Screen saver", "1").LogMessageToFile("Screen saver message")
+        Finally
+            Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", Nothing)
+            File.Delete(blocker)
+        End Try
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Server.Dispose()
     End Sub

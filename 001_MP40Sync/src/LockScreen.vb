@@ -32,7 +32,9 @@ Public Class LockScreen
 
     Private Async Sub launchUWP(ByVal uri As Uri)
         Try
-            Launcher.LaunchUriAsync(uri)
+            If Not Await Launcher.LaunchUriAsync(uri) Then
+                _logging.LogMessageToFile("LockScreen LaunchUWP failed: " & uri.ToString)
+            End If
 
         Catch ex As Exception
             _logging.LogMessageToFile("LockScreen LaunchUWP error: " & ex.Message)

@@ -95,6 +95,7 @@ Public Class Logging
 
     ' Log a message to the logfile.
     Public Sub LogMessageToFile(ByRef LogMsg As String)
+        Dim FileNum As Integer = 0
         Try
             Console.WriteLine(Now & vbTab & LogMsg)
 
@@ -141,7 +142,7 @@ Public Class Logging
                 ' file.
                 Static PreviousDay As DateTime = #1/1/2000#
 
-                Dim FileNum As Integer = FreeFile()
+                FileNum = FreeFile()
                 ' The file is opened and closed for each message with shared access, so it is not
                 ' held locked between writes.
                 FileOpen(FileNum, LogFile(), OpenMode.Append, OpenAccess.Default, OpenShare.Shared)
@@ -179,6 +180,7 @@ Public Class Logging
                 PrintLine(FileNum, Now & vbTab & LogMsg)
 
                 FileClose(FileNum)
+                FileNum = 0
 
                 ' Once daily remove any logfiles older than our threshold.
                 If NextDayToDelete < Now Then
@@ -208,8 +210,10 @@ Public Class Logging
             End If
 
         Catch ex As Exception
-            ' The program name is used as the event source.
-            EventLog.WriteEntry(_ProgramName, "Failed to write to file " & LogFile() & ". Error returned = " & ex.Message, EventLogEntryType.Error)
+            ' A file left open by a failed write is closed.
+            If FileNum <> 0 Then FileClose(FileNum)
+            ' The program name is used as the event source. WriteToEventLog swallows its own errors.
+            WriteToEventLog("Failed to write to file " & LogFile() & ". Error returned = " & ex.Message, _ProgramName, EventLogEntryType.Error, "Application")
         End Try
 
     End Sub

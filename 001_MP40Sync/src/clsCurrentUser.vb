@@ -42,7 +42,8 @@ Public Class clsCurrentUser
             Return CType(My.Computer.Registry.GetValue(ccRegistryKey, ccRegistryScreenSaverTimeOut, "0"), Integer)
         End Get
         Set(ByVal value As Integer)
-            My.Computer.Registry.SetValue(ccRegistryKey, ccRegistryScreenSaverTimeOut, value)
+            ' Stored as a string value, as Windows keeps it.
+            My.Computer.Registry.SetValue(ccRegistryKey, ccRegistryScreenSaverTimeOut, value.ToString())
         End Set
     End Property
 

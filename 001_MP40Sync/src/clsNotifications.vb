@@ -45,7 +45,9 @@ Public Class clsNotifications
 
             ' Timer intervals are in milliseconds, e.g. a RefreshRate of 10 gives 10000.
             If _tmrRefresh.Interval <> _RefreshInterval * 1000 Then
-                ' Reassigning the WithEvents field moves the Elapsed handler to the new timer.
+                ' Reassigning the WithEvents field moves the Elapsed handler to the new timer. The old
+                ' one is disposed, so it stops.
+                _tmrRefresh.Dispose()
                 _tmrRefresh = New Timers.Timer
                 With _tmrRefresh
                     .Interval = _RefreshInterval * 1000

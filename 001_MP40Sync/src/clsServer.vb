@@ -291,7 +291,7 @@ Public Class clsServer
                         End If
 
                         ' Line breaks become spaces so the ticker text stays on a single line.
-                        _Server_TickerText = dr.Item("ScreenSaverTickerText").Replace(vbCr, " ").Replace(vbLf, " ")
+                        _Server_TickerText = (dr.Item("ScreenSaverTickerText") & "").Replace(vbCr, " ").Replace(vbLf, " ")
                         ' An empty size falls back to 40.
                         _Server_TickerFontSize = If(dr.Item("TickerFontSize") <> "", CType(dr.Item("TickerFontSize"), Integer), 40)
                         ' Arial is used unless the requested family is installed. The match

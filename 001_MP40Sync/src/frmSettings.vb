@@ -186,6 +186,8 @@ Public Class frmSettings
                 .StartInfo.Arguments = "/name Microsoft.Personalization /page pageWallpaper"
             End With
             proc.Start()
+            ' The started program runs on by itself; only this process's handle on it is let go.
+            proc.Dispose()
         Catch ex As Exception
             MsgBox("Failed To open the Windows background dialog. " & ex.Message, MsgBoxStyle.Exclamation, _ProgramName)
         End Try
@@ -216,8 +218,9 @@ Public Class frmSettings
         If Dt IsNot Nothing Then
             If Dt.Rows.Count > 0 AndAlso Dt.Columns.Count > 0 Then
                 ' Only a "success" value in the Status column of the first row counts. A null
-                ' result, an empty table or any other status shows the failure message.
-                If Dt.Rows(0)("Status") = "success" Then
+                ' result, an empty table, a missing Status column or any other status shows the
+                ' failure message.
+                If Dt.Columns.Contains("Status") AndAlso Dt.Rows(0)("Status") = "success" Then
                     ConnectionSuccess = True
                     MsgBox("Connected successfully! ", MsgBoxStyle.Information, _ProgramName)
                 End If

@@ -48,8 +48,9 @@ Module modFunctions
 
             Dim xmlDoc As XmlDocument = New XmlDocument()
 
-            ' Wraps the object under one root, e.g. {"a":1} becomes { "rootNode": {"a":1} }.
-            jsonString = "{ ""rootNode"": {" + jsonString.Trim().TrimStart("{"c).TrimEnd("}"c) + "} }"
+            ' Wraps the object under one root, e.g. {"a":1} becomes { "rootNode": {"a":1} }. Only its own
+            ' outer braces are taken off, so a nested object at either end stays whole.
+            jsonString = "{ ""rootNode"": {" + Text.RegularExpressions.Regex.Replace(jsonString.Trim(), "^\{|\}$", "") + "} }"
             xmlDoc = Newtonsoft.Json.JsonConvert.DeserializeXmlNode(jsonString)
 
             Dim ds As DataSet = New DataSet()

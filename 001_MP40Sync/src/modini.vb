@@ -58,7 +58,7 @@ Err_Handler:
         WritePrivateProfileString(Section, Key, Value, INIFile)
         Exit Sub
 Err_ExistHandler:
-        Err.Raise(Err.Description)
+        Err.Raise(Err.Number, Err.Source, Err.Description)
     End Sub
 
 End Module

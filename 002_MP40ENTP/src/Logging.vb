@@ -68,6 +68,7 @@ Public Class Logging
     End Function
     Public Sub LogMessageToFile(ByRef LogMsg As String)
         'Note: Next function only works on a single thread.  If you write to file from multiple threads, will overlap and eventually lockout other threads
+        Dim nb As Integer = 0
         Try
 
             ' The console copy is written even when the registry turns file logging off.
@@ -107,7 +108,7 @@ Public Class Logging
                 ' a date change and writes the header.
                 Static Dte_LastFileDate As DateTime = #1/1/2000#
 
-                Dim nb As Integer = FreeFile()
+                nb = FreeFile()
                 ' The file is opened and closed for every message, so each call appends to the
                 ' file for the current day.
                 FileOpen(nb, LogFile(), OpenMode.Append, , OpenShare.Shared)
@@ -144,6 +145,7 @@ Public Class Logging
 
                 PrintLine(nb, Now & vbTab & LogMsg)
                 FileClose(nb)
+                nb = 0
 
                 'Check whether we need to bother with purge
 
@@ -173,8 +175,10 @@ Public Class Logging
                 End If
             End If
         Catch Ex As Exception
-            ' This call sits inside the Catch, so an exception it raises reaches the caller.
-            EventLog.WriteEntry(_ProgramName, "Failed to write to file " & LogFile() & ". Error returned = " & Ex.Message, EventLogEntryType.Error)
+            ' A file left open by a failed write is closed.
+            If nb <> 0 Then FileClose(nb)
+            ' WriteToEventLog swallows its own errors, so none reaches the caller.
+            WriteToEventLog("Failed to write to file " & LogFile() & ". Error returned = " & Ex.Message, _ProgramName, EventLogEntryType.Error, "Application")
         End Try
     End Sub
 End Class

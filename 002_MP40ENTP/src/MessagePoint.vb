@@ -253,11 +253,12 @@ Public Class MessagePoint
           Try
             If _PP IsNot Nothing AndAlso _PPT.Presentations.Count > 0 Then
               ' Marking the presentation saved before Close stops PowerPoint from asking to save
-              ' the slide deletions and setting changes.
-              If _PPT.Presentations(_PPT.Presentations.Count).Saved = 0 Then
-                _PPT.Presentations(_PPT.Presentations.Count).Saved = Microsoft.Office.Core.MsoTriState.msoTrue
+              ' the slide deletions and setting changes. Only the screensaver's own presentation
+              ' is closed, not whichever other one PowerPoint holds last.
+              If _PP.Saved = 0 Then
+                _PP.Saved = Microsoft.Office.Core.MsoTriState.msoTrue
               End If
-              _PPT.Presentations(_PPT.Presentations.Count).Close()
+              _PP.Close()
             End If
             Exit For
           Catch e As Exception
@@ -417,7 +418,7 @@ Public Class MessagePoint
                 If .SlideShowTransition.AdvanceTime = 0 AndAlso OpenPresentation.Slides.Count > 1 Then .SlideShowTransition.AdvanceTime = 5
               End With
             Next
-            If System.Runtime.InteropServices.Marshal.IsComObject(objSlide) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objSlide)
+            If objSlide IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(objSlide) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objSlide)
           End If
           Variables._Logging.LogMessageToFile("Presentation checked")
           Exit For
@@ -467,7 +468,6 @@ Public Class MessagePoint
           Forms.Application.DoEvents()
           ' Bring pp to front.
           BringPowerPointToFront(p.FullName)
-          If System.Runtime.InteropServices.Marshal.IsComObject(sspp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(sspp)
           ' required by win95/98
           Forms.Application.DoEvents()
           Variables._Logging.LogMessageToFile("Slideshow checked ")
@@ -496,6 +496,7 @@ Public Class MessagePoint
       filename = Path.GetFileName(filename)
 
       For Each p In Process.GetProcesses
+        IsCorrect = False
         ' Processes without a main window have an empty title and are skipped.
         If p.MainWindowTitle.Length > 0 Then
           If p.ProcessName = "POWERPNT" Then
@@ -681,12 +682,12 @@ Public Class MessagePoint
       If p.MainWindowTitle.Length > 0 Then
         If p.ProcessName = "POWERPNT" Or p.ProcessName = "POWERPNT.EXE" Or p.ProcessName = "PPTVIEW" Or p.ProcessName = "PPTVIEW.EXE" Then
           Dim tempwn As String = name
-          ' .pptx is removed before .ppt, so deck.pptx becomes deck and not deckx.
+          ' .pptx and .pptm are removed before .ppt, so deck.pptx becomes deck and not deckx.
           tempwn = tempwn.Replace(".pptx", "")
           tempwn = tempwn.Replace(".ppsx", "")
+          tempwn = tempwn.Replace(".pptm", "")
           tempwn = tempwn.Replace(".ppt", "")
           tempwn = tempwn.Replace(".pps", "")
-          tempwn = tempwn.Replace(".pptm", "")
           ' The exact bracketed name, for example [deck.pptx], is tried first, then the name
           ' without its extension, for example [deck].
           If p.MainWindowTitle.Contains("[" & name & "]") Then

@@ -111,7 +111,7 @@ Public Class frmMain
                 Case "/c"
                     MessageBox.Show("The configuration settings are synchronized automatically with your MessagePoint server. Make sure that your MessagePoint Sync application is running. ", My.Application.Info.Title, MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Case "/p"
-                    ' Preview mode shows nothing; the form still runs hidden.
+                    ' Preview mode shows nothing.
                     GoTo endhere
                 Case "/s"
                     MP = New MessagePoint("MP40ENT", "EN", Nothing, Nothing, Nothing)
@@ -192,6 +192,9 @@ Public Class frmMain
             End Select
 
 endhere:
+            ' Only the show keeps the hidden form running; after the message, in preview or with no
+            ' switch, the program ends.
+            If ll <> "/s" Then End
 
         Catch ex As Exception
             _Logging.LogMessageToFile("Error: " & ex.Message)

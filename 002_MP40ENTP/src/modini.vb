@@ -30,7 +30,7 @@ err1:       On Error GoTo err2
                 WritePrivateProfileString(Section, Key, Value, INIFile)
             End If
             Exit Sub
-err2:       Err.Raise(CInt(Err.Description))
+err2:       Err.Raise(Err.Number, Err.Source, Err.Description)
         End If
     End Sub
 End Module

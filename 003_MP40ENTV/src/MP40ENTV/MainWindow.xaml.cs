@@ -187,8 +187,10 @@ namespace MP40ENTV
             // Server is expected to end with a slash, since the path is appended directly.
             string address = Server + "api/ClientAppApi/IncrementVideo?FileID=" + FileID.ToString();
 
-            System.Net.WebClient client2 = new System.Net.WebClient();
-            String data = client2.DownloadString(address);
+            using (System.Net.WebClient client2 = new System.Net.WebClient())
+            {
+                String data = client2.DownloadString(address);
+            }
         }
 
         private string Server
