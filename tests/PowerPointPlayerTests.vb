@@ -94,20 +94,19 @@ Public Class PowerPointPlayerTests
 
     <Fact>
     Public Sub EndingClosesItsOwnPresentationAndNotAnotherOneInPowerPoint()
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "mp40test-" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(folder)
-        File.Copy(Deck, Path.Combine(folder, "ScreenSaverFile.pptx"))
-        File.Copy(Deck, Path.Combine(folder, "Other.pptx"))
-        GetType(MP40ENTP.MessagePoint).Assembly.GetType("MP40ENTP.Variables").GetField("_Logging").SetValue(Nothing, New MP40ENTP.Logging("ValneRio", "MP40ENT", "Tests", "1"))
-        Dim mp As New MP40ENTP.MessagePoint("MP40ENT", "EN", Nothing, Nothing, Nothing) With {.Presentation = Path.Combine(folder, "ScreenSaverFile.pptx")}
-        mp.StartScreenSaver()
-        ' PowerPoint runs once per user, so a presentation of the user's own may be open in it too.
-        Dim powerPoint As Object = GetType(MP40ENTP.MessagePoint).GetProperty("_PPT", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(mp)
-        powerPoint.Presentations.Open(Path.Combine(folder, "Other.pptx"))
-        mp.EndScreenSaver(False, False)
-        Assert.Equal(1, powerPoint.Presentations.Count)
-        Assert.Equal(Path.Combine(folder, "Other.pptx"), powerPoint.Presentations(1).FullName)
-        Directory.Delete(folder, True)
+        Using folder As New ProgramRun("")
+            File.Copy(Deck, Path.Combine(folder.Home, "ScreenSaverFile.pptx"))
+            File.Copy(Deck, Path.Combine(folder.Home, "Other.pptx"))
+            GetType(MP40ENTP.MessagePoint).Assembly.GetType("MP40ENTP.Variables").GetField("_Logging").SetValue(Nothing, New MP40ENTP.Logging("ValneRio", "MP40ENT", "Tests", "1"))
+            Dim mp As New MP40ENTP.MessagePoint("MP40ENT", "EN", Nothing, Nothing, Nothing) With {.Presentation = Path.Combine(folder.Home, "ScreenSaverFile.pptx")}
+            mp.StartScreenSaver()
+            ' PowerPoint runs once per user, so a presentation of the user's own may be open in it too.
+            Dim powerPoint As Object = GetType(MP40ENTP.MessagePoint).GetProperty("_PPT", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(mp)
+            powerPoint.Presentations.Open(Path.Combine(folder.Home, "Other.pptx"))
+            mp.EndScreenSaver(False, False)
+            Assert.Equal(1, powerPoint.Presentations.Count)
+            Assert.Equal(Path.Combine(folder.Home, "Other.pptx"), powerPoint.Presentations(1).FullName)
+        End Using
     End Sub
 
     <Fact>
