@@ -160,7 +160,7 @@ Public Class Logging
                     PrintLine(FileNum, "")
                     PrintLine(FileNum, "+-------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------")
                     PrintLine(FileNum, "|   ")
-                    PrintLine(FileNum, "|   Current time:              " & Now.ToString & " (" & myCultureInfo.DateTimeFormat.ShortDatePattern.ToString & " " & myTimeZone.StandardName & " " & myTimeZone.DaylightName.ToString & ") ")
+                    PrintLine(FileNum, "|   Current time:              " & Now.ToString & " (" & myCultureInfo.DateTimeFormat.ShortDatePattern & " " & myTimeZone.StandardName & " " & myTimeZone.DaylightName & ") ")
                     PrintLine(FileNum, "|   Current time (UTC):        " & System.DateTime.UtcNow.ToString)
                     PrintLine(FileNum, "|   Computer name:             " & My.Computer.Name)
                     PrintLine(FileNum, "|   Operating system:          " & My.Computer.Info.OSFullName)
@@ -193,7 +193,7 @@ Public Class Logging
                     strFilename = strFilename.ToLower
 
                     For Each f In Directory.GetFiles(strLogFolder)
-                        Dim FileNameWithoutPath = Path.GetFileNameWithoutExtension(f.ToString.ToLower)
+                        Dim FileNameWithoutPath = Path.GetFileNameWithoutExtension(f.ToLower)
                         If FileNameWithoutPath.StartsWith(LogfileName.ToLower) Then
                             If FileNameWithoutPath < strFilename Then
                                 File.Delete(f)

@@ -61,7 +61,7 @@ Public Class clsNotifications
     Private Sub _tmrRefresh_Elapsed(sender As Object, e As System.Timers.ElapsedEventArgs) Handles _tmrRefresh.Elapsed
         On Error Resume Next
         ' The server value must end with a slash, because the API path is appended directly.
-        Dim table = modFunctions.GetJSON(_MessagePointServer & "api/ClientAppApi/GetTextNotification?username=" & Environment.UserName.ToString)
+        Dim table = modFunctions.GetJSON(_MessagePointServer & "api/ClientAppApi/GetTextNotification?username=" & Environment.UserName)
         If table Is Nothing Then
             Exit Sub
         End If

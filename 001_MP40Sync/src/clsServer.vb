@@ -229,7 +229,7 @@ Public Class clsServer
 
             ' The path is appended directly, so MessagePointServer is expected to end with a
             ' slash.
-            dt = modFunctions.GetJSON(MessagePointServer & "api/ClientAppApi/GetChannelInfo?username=" & Environment.UserName.ToString & "&computername=" & My.Computer.Name)
+            dt = modFunctions.GetJSON(MessagePointServer & "api/ClientAppApi/GetChannelInfo?username=" & Environment.UserName & "&computername=" & My.Computer.Name)
 
             If dt IsNot Nothing Then
                 If dt.Rows.Count > 0 Then
@@ -248,7 +248,7 @@ Public Class clsServer
                         _Server_ActiveFile = CType(dr.Item("Filename"), String)
                         _Server_FileID = CType(dr.Item("FileID"), Integer)
                         ' ToUniversalTime treats a parsed time with no offset as local time.
-                        _Server_ActiveFileLastWriteUTC = CType(Convert.ToDateTime(dr.Item("FilenameLastWriteUTC")), DateTime).ToUniversalTime()
+                        _Server_ActiveFileLastWriteUTC = Convert.ToDateTime(dr.Item("FilenameLastWriteUTC")).ToUniversalTime()
                         _Server_RunNativePowerPoint = CBool(dr.Item("RunNativePowerPoint") <> "false")
                         _Server_ScreenSaveTimeout = CType(dr.Item("ScreenSaveTimeOut"), Integer)
                         _Server_LockScreenPicture = CType(dr.Item("LoginPicture"), String)
@@ -333,7 +333,7 @@ Public Class clsServer
                         ' Reached only when every field above was read without an exception.
                         ServerInfoLoaded = True
                     Else
-                        Dim strAlert As String = "User " & Environment.UserName.ToString & " is not assigned to a MessagePoint channel!"
+                        Dim strAlert As String = "User " & Environment.UserName & " is not assigned to a MessagePoint channel!"
                         _logging.LogMessageToFile(strAlert)
                         RaiseEvent ErrorOccured(strAlert)
                         Exit Sub

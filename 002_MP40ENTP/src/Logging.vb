@@ -127,7 +127,7 @@ Public Class Logging
                     PrintLine(nb, "")
                     PrintLine(nb, "+-------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------")
                     PrintLine(nb, "|   ")
-                    PrintLine(nb, "|   Current time:              " & Now.ToString & " (" & cultureInfo.DateTimeFormat.ShortDatePattern.ToString & " " & TimeZone.StandardName & " " & TimeZone.DaylightName.ToString() & ") ")
+                    PrintLine(nb, "|   Current time:              " & Now.ToString & " (" & cultureInfo.DateTimeFormat.ShortDatePattern & " " & TimeZone.StandardName & " " & TimeZone.DaylightName & ") ")
                     PrintLine(nb, "|   Current time (UTC):        " & Date.UtcNow.ToString)
                     PrintLine(nb, "|   Computer name:             " & My.Computer.Name)
                     PrintLine(nb, "|   Operating system:          " & My.Computer.Info.OSFullName)

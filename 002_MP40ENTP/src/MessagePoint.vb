@@ -187,7 +187,7 @@ Public Class MessagePoint
     ' IncrementVideo?FileID=42.
     Dim url As String = Server & "api/ClientAppApi/IncrementVideo?FileID=" & FileID
     Dim wc As Net.WebClient = New Net.WebClient()
-    Dim response As String = wc.DownloadString(url)
+    wc.DownloadString(url)
   End Sub
 
   Public Async Function IncementMPViewCountAsync(FileID As Integer) As Threading.Tasks.Task(Of String)
@@ -200,13 +200,10 @@ Public Class MessagePoint
       ' Three levels up strips the company, product and version folders that
       ' CurrentUserApplicationData includes. The INI is then found under a fixed subfolder and
       ' named after _ProductCode.
-      Dim inidir As String = Path.Combine(Path.GetFullPath(Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "..\..\..\")), "ValneRio\" & _ProductCode & ".INI")
+      Dim iniFile As String = Path.Combine(Path.GetFullPath(Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "..\..\..\")), "ValneRio\" & _ProductCode & ".INI")
 
-      Dim ret As String
       ' Get values from INI file.
-      ret = ReadIni(inidir, "Connection", "Server")
-
-      Return ret
+      Return ReadIni(iniFile, "Connection", "Server")
     End Get
   End Property
 
@@ -513,7 +510,7 @@ Public Class MessagePoint
             End If
 
             If IsCorrect Then
-              FindWindowString(Nothing, p.MainWindowTitle.ToString)
+              FindWindowString(Nothing, p.MainWindowTitle)
               ret = p.MainWindowHandle.ToInt32
               If ret > 0 Then
                 ret = SetForegroundWindow(ret)
@@ -701,7 +698,7 @@ Public Class MessagePoint
           End If
 
           If IsCorrect Then
-            FindWindow(Nothing, p.MainWindowTitle.ToString)
+            FindWindow(Nothing, p.MainWindowTitle)
             ret = p.MainWindowHandle.ToInt32
             If ret > 0 Then
               ret = SetForegroundWindow(ret)

@@ -187,9 +187,9 @@ namespace MP40ENTV
             // Server is expected to end with a slash, since the path is appended directly.
             string address = Server + "api/ClientAppApi/IncrementVideo?FileID=" + FileID.ToString();
 
-            using (System.Net.WebClient client2 = new System.Net.WebClient())
+            using (System.Net.WebClient client = new System.Net.WebClient())
             {
-                String data = client2.DownloadString(address);
+                client.DownloadString(address);
             }
         }
 
@@ -203,10 +203,8 @@ namespace MP40ENTV
 
         private void SetTextContent() 
         {
-            SolidColorBrush c = new SolidColorBrush();
             BrushConverter bc = new BrushConverter();
-            c = (SolidColorBrush)bc.ConvertFrom(i.Read("TickerColor", "Ticker"));
-            AnimatedText.Foreground = c;
+            AnimatedText.Foreground = (SolidColorBrush)bc.ConvertFrom(i.Read("TickerColor", "Ticker"));
             AnimatedText.FontSize = Convert.ToDouble(i.Read("TickerFontSize", "Ticker"));
             AnimatedText.FontFamily = new System.Windows.Media.FontFamily(i.Read("TickerFontFamily", "Ticker"));
             AnimatedText.Text = i.Read("TickerText", "Ticker");
