@@ -100,9 +100,9 @@ Public Class Logging
             Console.WriteLine(Now & vbTab & LogMsg)
 
             ' The registry flags are read on the first call only, so changing them takes effect
-            ' after a restart. When bLogging is True, nothing is written to file.
+            ' after a restart. When bNoLogFiles is True, nothing is written to file.
             Static bChecked As Boolean = False
-            Static bLogging As Boolean = False
+            Static bNoLogFiles As Boolean = False
 
             ' Check registry to see if we need to turn logging off.
             If bChecked = False Then
@@ -110,21 +110,21 @@ Public Class Logging
                 ' Any of the three keys set to "1" turns file logging off. No key can turn it back
                 ' on.
                 If My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\ValneRio", "NoLogFiles", "0") = "1" Then
-                    bLogging = True
+                    bNoLogFiles = True
                 End If
 
                 If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\ValneRio", "NoLogFiles", "0") = "1" Then
-                    bLogging = True
+                    bNoLogFiles = True
                 End If
 
                 If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\ValneRio\" & _ProgramName, "NoLogFiles", "0") = "1" Then
-                    bLogging = True
+                    bNoLogFiles = True
                 End If
 
                 bChecked = True
             End If
 
-            If bLogging = False Then
+            If bNoLogFiles = False Then
                 ' Determine folder where we should store the logfile.
                 Dim strLogFolder As String = LogFolder()
 

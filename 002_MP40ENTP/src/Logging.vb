@@ -42,12 +42,12 @@ Public Class Logging
     Public Function WriteToEventLog(Entry As String, AppName As String, EventType As EventLogEntryType, LogName As String) As Boolean
         Dim objEventLog As New EventLog()
         ' Static, so the source check runs on the first call of each instance only.
-        Static Bln_First As Boolean = False
+        Static Bln_SourceChecked As Boolean = False
 
         Try
             'Register the App as an Event Source
-            If Not Bln_First Then
-                Bln_First = True
+            If Not Bln_SourceChecked Then
+                Bln_SourceChecked = True
 
                 If Not EventLog.SourceExists(AppName) Then
 
@@ -97,7 +97,7 @@ Public Class Logging
 
                 Dim FolderName As String = LogFolder()
 
-                Static Dte_LastNewFileWrite As DateTime = DateAndTime.Now
+                Static Dte_NextPurge As DateTime = DateAndTime.Now
 
                 If Not Directory.Exists(FolderName) Then
                     Directory.CreateDirectory(FolderName)
@@ -149,9 +149,9 @@ Public Class Logging
 
                 'Check whether we need to bother with purge
 
-                If Dte_LastNewFileWrite < Now Then
+                If Dte_NextPurge < Now Then
 
-                    Dte_LastNewFileWrite = Now.AddDays(1)
+                    Dte_NextPurge = Now.AddDays(1)
                     Dim Dte_PurgeThreshold As DateTime = Now.AddDays(-_logdeletethreshold)
 
                     ' Lowercased to match the lowercased file names it is compared against.

@@ -678,20 +678,20 @@ Public Class MessagePoint
     For Each p In Process.GetProcesses
       If p.MainWindowTitle.Length > 0 Then
         If p.ProcessName = "POWERPNT" Or p.ProcessName = "POWERPNT.EXE" Or p.ProcessName = "PPTVIEW" Or p.ProcessName = "PPTVIEW.EXE" Then
-          Dim tempwn As String = name
+          Dim nameNoExt As String = name
           ' .pptx and .pptm are removed before .ppt, so deck.pptx becomes deck and not deckx.
-          tempwn = tempwn.Replace(".pptx", "")
-          tempwn = tempwn.Replace(".ppsx", "")
-          tempwn = tempwn.Replace(".pptm", "")
-          tempwn = tempwn.Replace(".ppt", "")
-          tempwn = tempwn.Replace(".pps", "")
+          nameNoExt = nameNoExt.Replace(".pptx", "")
+          nameNoExt = nameNoExt.Replace(".ppsx", "")
+          nameNoExt = nameNoExt.Replace(".pptm", "")
+          nameNoExt = nameNoExt.Replace(".ppt", "")
+          nameNoExt = nameNoExt.Replace(".pps", "")
           ' The exact bracketed name, for example [deck.pptx], is tried first, then the name
           ' without its extension, for example [deck].
           If p.MainWindowTitle.Contains("[" & name & "]") Then
             IsCorrect = True
           Else
             If name.Contains(".ppt") Or name.Contains(".pps") Or name.Contains(".pptx") Or name.Contains(".ppsx") Or name.Contains(".pptm") Then
-              If p.MainWindowTitle.Contains("[" & tempwn & "]") Then
+              If p.MainWindowTitle.Contains("[" & nameNoExt & "]") Then
                 IsCorrect = True
               End If
             End If

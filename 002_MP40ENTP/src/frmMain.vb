@@ -97,17 +97,17 @@ Public Class frmMain
 
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         Try
-            Dim ll As String = ""
+            Dim mode As String = ""
             If My.Application.CommandLineArgs.Count > 0 Then
                 ' Only the first two characters are compared, so forms like "/p 1234" or "/c:1234"
                 ' still match "/p" and "/c".
-                ll = My.Application.CommandLineArgs(0).ToLower(CultureInfo.InvariantCulture).Trim
-                If ll.Length >= 2 Then ll = ll.Substring(0, 2)
+                mode = My.Application.CommandLineArgs(0).ToLower(CultureInfo.InvariantCulture).Trim
+                If mode.Length >= 2 Then mode = mode.Substring(0, 2)
             End If
             ' On a machine named "devhost" the switch is always treated as "/s", whatever
             ' arguments were passed.
-            If My.Computer.Name.ToLower = "devhost" Then ll = "/s"
-            Select Case ll
+            If My.Computer.Name.ToLower = "devhost" Then mode = "/s"
+            Select Case mode
                 Case "/c"
                     MessageBox.Show("The configuration settings are synchronized automatically with your MessagePoint server. Make sure that your MessagePoint Sync application is running. ", My.Application.Info.Title, MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Case "/p"
@@ -146,10 +146,10 @@ Public Class frmMain
                         End
                     End If
 
-                    Dim mye As String = IO.Path.GetExtension(CachedActiveFile)
+                    Dim ext As String = IO.Path.GetExtension(CachedActiveFile)
                     ' The playback copy sits beside the cached file, e.g. "C:\cache\show.pptx"
                     ' gives "C:\cache\ScreenSaverFile.pptx".
-                    Dim myactiveFile As String = IO.Path.Combine(IO.Path.GetDirectoryName(CachedActiveFile), "ScreenSaverFile" & mye)
+                    Dim myactiveFile As String = IO.Path.Combine(IO.Path.GetDirectoryName(CachedActiveFile), "ScreenSaverFile" & ext)
 
                     If IO.File.Exists(CachedActiveFile) Then
                         Dim doCopy As Boolean = False
@@ -194,7 +194,7 @@ Public Class frmMain
 endhere:
             ' Only the show keeps the hidden form running; after the message, in preview or with no
             ' switch, the program ends.
-            If ll <> "/s" Then End
+            If mode <> "/s" Then End
 
         Catch ex As Exception
             _Logging.LogMessageToFile("Error: " & ex.Message)

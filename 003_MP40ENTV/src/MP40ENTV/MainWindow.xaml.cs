@@ -17,7 +17,7 @@ namespace MP40ENTV
         private double prevX = 0;
         private double prevY = 0;
         private double MouseMovePixelCount = 0;
-        private INI i;
+        private INI ini;
         private bool _CountViews;
 
         /// <summary>
@@ -32,9 +32,9 @@ namespace MP40ENTV
             _CountViews = CountViews;
             InitializeComponent();
 
-            i = new INI(ccINIFile);
+            ini = new INI(ccINIFile);
 
-            if (i != null)
+            if (ini != null)
             {
                 SetUIContent();
                 doubleAnimation.Completed += DoubleAnimation_Completed;
@@ -74,7 +74,7 @@ namespace MP40ENTV
         {
             // Only restyles when the settings hold new non-empty text; otherwise the same text
             // scrolls again.
-            if (!String.IsNullOrEmpty(i.Read("TickerText", "Ticker")) && i.Read("TickerText", "Ticker") != AnimatedText.Text) {
+            if (!String.IsNullOrEmpty(ini.Read("TickerText", "Ticker")) && ini.Read("TickerText", "Ticker") != AnimatedText.Text) {
                 SetTextContent();
                 RefreshTextAnimation();
             } else {
@@ -95,11 +95,11 @@ namespace MP40ENTV
             // TickerSpeed is in pixels per second: a 1000 px text and a 1920 px window at speed
             // 100 give a 29.2 s pass. A speed of zero makes the divisor zero and Convert throws on
             // text that is not a number.
-            doubleAnimation.Duration = TimeSpan.FromSeconds((AnimatedText.ActualWidth + this.ActualWidth) / Convert.ToDouble(i.Read("TickerSpeed", "Ticker")));
-            AnimatedText.Margin = new Thickness(0, UpdateTextPosition(i.Read("TickerHorizontalPosition", "Ticker")), 0, 0);
+            doubleAnimation.Duration = TimeSpan.FromSeconds((AnimatedText.ActualWidth + this.ActualWidth) / Convert.ToDouble(ini.Read("TickerSpeed", "Ticker")));
+            AnimatedText.Margin = new Thickness(0, UpdateTextPosition(ini.Read("TickerHorizontalPosition", "Ticker")), 0, 0);
             // The animated property changes with direction, so FlowDirection is set in the same
             // call that picks it.
-            AnimatedText.BeginAnimation(GetTextDirection(Convert.ToInt32(i.Read("TickerDirection", "Ticker"))), doubleAnimation);
+            AnimatedText.BeginAnimation(GetTextDirection(Convert.ToInt32(ini.Read("TickerDirection", "Ticker"))), doubleAnimation);
         }
 
         private void SetUIContent()
@@ -115,7 +115,7 @@ namespace MP40ENTV
         private async void SetMediaContent()
         {
     
-            string fileName = i.Read("CachedActiveFile", "ScreenSaver");
+            string fileName = ini.Read("CachedActiveFile", "ScreenSaver");
             string ext = Path.GetExtension(fileName);
             // Plays a copy named "ScreenSaverFile" plus the original extension, in the same folder
             // as the cached file.
@@ -162,7 +162,7 @@ namespace MP40ENTV
                 // affected.
                 try
                 {
-                    int FileID = Convert.ToInt32(i.Read("FileID", "ScreenSaver"));
+                    int FileID = Convert.ToInt32(ini.Read("FileID", "ScreenSaver"));
                     await IncementMPViewCountAsync(FileID);
                 }
                 catch
@@ -197,17 +197,17 @@ namespace MP40ENTV
         {
             get
             {
-                return i.Read("Server", "Connection");
+                return ini.Read("Server", "Connection");
             }
         }
 
         private void SetTextContent() 
         {
             BrushConverter bc = new BrushConverter();
-            AnimatedText.Foreground = (SolidColorBrush)bc.ConvertFrom(i.Read("TickerColor", "Ticker"));
-            AnimatedText.FontSize = Convert.ToDouble(i.Read("TickerFontSize", "Ticker"));
-            AnimatedText.FontFamily = new System.Windows.Media.FontFamily(i.Read("TickerFontFamily", "Ticker"));
-            AnimatedText.Text = i.Read("TickerText", "Ticker");
+            AnimatedText.Foreground = (SolidColorBrush)bc.ConvertFrom(ini.Read("TickerColor", "Ticker"));
+            AnimatedText.FontSize = Convert.ToDouble(ini.Read("TickerFontSize", "Ticker"));
+            AnimatedText.FontFamily = new System.Windows.Media.FontFamily(ini.Read("TickerFontFamily", "Ticker"));
+            AnimatedText.Text = ini.Read("TickerText", "Ticker");
         }
 
         /// <summary>
@@ -242,7 +242,7 @@ namespace MP40ENTV
             MediaBackgroud.Position = new System.TimeSpan(0); 
 
             // Picks up ticker text that was empty at start but has since been set.
-            if (String.IsNullOrEmpty(AnimatedText.Text) && !String.IsNullOrEmpty(i.Read("TickerText", "Ticker"))) 
+            if (String.IsNullOrEmpty(AnimatedText.Text) && !String.IsNullOrEmpty(ini.Read("TickerText", "Ticker"))) 
             {
                 SetTextContent();
                 RefreshTextAnimation();
@@ -251,7 +251,7 @@ namespace MP40ENTV
 
         private void RefreshBackgroundMedia() 
         {
-            string fileName = i.Read("CachedActiveFile", "ScreenSaver");
+            string fileName = ini.Read("CachedActiveFile", "ScreenSaver");
 
             if (!String.IsNullOrEmpty(fileName) && fileName != MediaBackgroud.Source.OriginalString) 
             {
