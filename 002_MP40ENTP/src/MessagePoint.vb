@@ -510,7 +510,7 @@ Public Class MessagePoint
             End If
 
             If IsCorrect Then
-              FindWindowString(Nothing, p.MainWindowTitle)
+              FindWindow(Nothing, p.MainWindowTitle)
               ret = p.MainWindowHandle.ToInt32
               If ret > 0 Then
                 ret = SetForegroundWindow(ret)
@@ -728,7 +728,6 @@ Public Class MessagePoint
     End If
   End Sub
 
-  Private Declare Function FindWindowString Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Integer
   Private Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Integer) As Integer
   Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Integer
 
