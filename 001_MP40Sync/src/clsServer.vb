@@ -85,7 +85,7 @@ Public Class clsServer
                         ' One minute between syncs. AutoReset is off and the Elapsed handler
                         ' restarts the timer only after Synchronize returns, so a slow sync never
                         ' overlaps the next one.
-                        .Interval = 60000
+                        .Interval = SyncServerSettingsInterval * 1000
                         .AutoReset = False
                         .Start()
                     End With
